@@ -232,8 +232,6 @@ Public Class Form1
                 imagePdfDocument.Save(outputFilePath)
                 e.Result = outputFilePath
             End Using
-        Catch ex As Exception
-            MessageBox.Show("转换过程中出现错误: " & ex.Message)
         Finally
             If Directory.Exists(tempImageFolder) Then
                 ' A recursive delete also removes every page image, whether the run succeeded or
