@@ -80,6 +80,7 @@ Public Class Form1
             ' Only the extension is checked, not whether the file exists or is a valid PDF.
             If filePath.EndsWith(".pdf", StringComparison.OrdinalIgnoreCase) Then
                 TextBoxINPUTPATH.Text = filePath
+                If CheckBoxSameIni.Checked Then TextBoxout.Text = Path.GetDirectoryName(filePath)
             Else
                 MessageBox.Show("确保拖入的是PDF文件路径.", "Invalid File", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
@@ -118,6 +119,8 @@ Public Class Form1
         End If
     End Sub
     Private Sub btnConvert_Click(sender As Object, e As EventArgs) Handles btnConvert.Click
+        ' While a run is busy, a second click is ignored and the running paths stay.
+        If worker.IsBusy Then Return
         ' Both paths are read from the text boxes at click time, so typed or dropped paths count
         ' as well as dialog picks.
         inputPdfPath = TextBoxINPUTPATH.Text
@@ -163,9 +166,10 @@ Public Class Form1
     End Sub
 
     Private Sub worker_DoWork(sender As Object, e As DoWorkEventArgs) Handles worker.DoWork
-        ' Pixels per inch is a fifteenth of the chosen dpi, and CInt rounds halves to even: 72
-        ' gives 11, 150 gives 22.5 and so 22, 1200 gives 180.
-        Dim DigitalMultiplier As Integer = CInt(CInt(e.Argument) * 0.15)
+        ' Pixels per inch is the chosen dpi.
+        Dim DigitalMultiplier As Integer = CInt(e.Argument)
+        ' The run keeps the paths it started with, even if others are picked while it runs.
+        Dim inputPdfPath As String = Me.inputPdfPath, outputFolderPath As String = Me.outputFolderPath
         ' A random folder name keeps separate runs from sharing or clobbering each other's page
         ' images.
         Dim tempImageFolder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
@@ -185,7 +189,7 @@ Public Class Form1
 
                     Dim pageSize As SizeF = pdfiumDocument.PageSizes(pageIndex)
                     ' Page sizes are in points, 1/72 inch. An A4 width of 595 points at 150 dpi
-                    ' gives 595 * 22 / 72 = 181.8, so 182 pixels.
+                    ' gives 595 * 150 / 72 = 1239.6, so 1240 pixels.
                     Dim width = CInt(pageSize.Width * DigitalMultiplier / 72.0)
                     Dim height = CInt(pageSize.Height * DigitalMultiplier / 72.0)
 
@@ -310,6 +314,11 @@ Public Class Form1
 
         ' 显示窗体
         frm.ShowDialog()
+        frm.Dispose()
+        qrCodeImage.Dispose()
+        qrCode.Dispose()
+        qrCodeData.Dispose()
+        qrGenerator.Dispose()
     End Sub
 
 End Class

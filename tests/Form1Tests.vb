@@ -150,7 +150,9 @@ Public Class Form1Tests
     Public Sub DroppingOnTheInputTakesOnlyPdfPaths()
         WithForm(Sub(form)
             Dim said = Answer(form, "OK")
+            form.CheckBoxSameIni.Checked = True
             Drag(form.TextBoxINPUTPATH, "DragDrop", "/data/a.PDF")
+            Assert.Equal("/data", form.TextBoxout.Text)
             Drag(form.TextBoxINPUTPATH, "DragDrop", "/data/a.txt")
             WaitUntil(Function() said.Count > 0)
             Assert.Equal("/data/a.PDF", form.TextBoxINPUTPATH.Text)
@@ -231,8 +233,8 @@ Public Class Form1Tests
             Assert.Equal("转换完成! 输出路径: " & result & vbCrLf & "您要打开文件吗？", said.Single())
             Assert.Equal(100, form.ProgressBar1.Value)
             Assert.Equal("100%", form.Labelprogress.Text)
-            ' 300 dpi gives 45 pixels an inch.
-            Dim pixels = {New Size(90, 135), New Size(180, 45)}
+            ' 300 dpi gives 300 pixels an inch.
+            Dim pixels = {New Size(600, 900), New Size(1200, 300)}
             Using document = PdfReader.Open(result, PdfDocumentOpenMode.Import)
                 Assert.Equal(2, document.PageCount)
                 For index = 0 To 1
@@ -249,6 +251,31 @@ Public Class Form1Tests
             End Using
         End Sub)
         Assert.Empty(Directory.GetDirectories(Path.GetTempPath()).Except(tempBefore).Where(Function(d) Directory.GetFiles(d, "Page_*.png").Any()))
+    End Sub
+
+    <Fact>
+    Public Sub ClicksAndPicksDuringARunLeaveItAlone()
+        Dim input = Path.Combine(folder, "长.pdf")
+        Using document As New PdfDocument()
+            For index = 1 To 30
+                document.AddPage()
+            Next
+            document.Save(input)
+        End Using
+        Dim other = Directory.CreateDirectory(Path.Combine(folder, "other")).FullName
+        WithForm(Sub(form)
+            Dim said = Answer(form, "No")
+            form.TextBoxINPUTPATH.Text = input
+            form.TextBoxout.Text = folder
+            form.btnConvert.PerformClick()
+            WaitUntil(Function() form.ProgressBar1.Value > 0)
+            form.TextBoxINPUTPATH.Text = Path.Combine(other, "b.pdf")
+            form.btnConvert.PerformClick()
+            form.CheckBoxSameIni.Checked = True
+            WaitUntil(Function() said.Count > 0)
+            Assert.StartsWith("转换完成! 输出路径: " & Path.Combine(folder, "长_图片版本.pdf"), said.Single())
+            Assert.Empty(Directory.GetFiles(other))
+        End Sub)
     End Sub
 
     <Fact>
@@ -287,18 +314,18 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub AboutShowsAQrCodeAndTheText()
-        Dim picture As Image = Nothing
+        Dim size As Size
         Dim text As String = Nothing
         WithForm(Sub(form)
             Dim said = Answer(form, Nothing, Sub(dialog)
-                                                 picture = dialog.Controls.OfType(Of PictureBox)().Single().Image
+                                                 size = dialog.Controls.OfType(Of PictureBox)().Single().Image.Size
                                                  text = dialog.Controls.OfType(Of TextBox)().Single().Text
                                              End Sub)
             form.Buttonabout.PerformClick()
             Assert.Equal({"关于软件"}, said)
         End Sub)
         ' Version 3 at level Q is 29 modules with a 4-module border, 20 pixels each.
-        Assert.Equal(New Size(740, 740), picture.Size)
+        Assert.Equal(New Size(740, 740), size)
         Assert.Contains("文字pdf转图片pdf", text)
     End Sub
 End Class
