@@ -167,7 +167,7 @@ Public Class Form1
 
     Private Sub worker_DoWork(sender As Object, e As DoWorkEventArgs) Handles worker.DoWork
         ' Pixels per inch is the chosen dpi.
-        Dim DigitalMultiplier As Integer = CInt(e.Argument)
+        Dim dpi As Integer = CInt(e.Argument)
         ' The run keeps the paths it started with, even if others are picked while it runs.
         Dim inputPdfPath As String = Me.inputPdfPath, outputFolderPath As String = Me.outputFolderPath
         ' A random folder name keeps separate runs from sharing or clobbering each other's page
@@ -190,8 +190,8 @@ Public Class Form1
                     Dim pageSize As SizeF = pdfiumDocument.PageSizes(pageIndex)
                     ' Page sizes are in points, 1/72 inch. An A4 width of 595 points at 150 dpi
                     ' gives 595 * 150 / 72 = 1239.6, so 1240 pixels.
-                    Dim width = CInt(pageSize.Width * DigitalMultiplier / 72.0)
-                    Dim height = CInt(pageSize.Height * DigitalMultiplier / 72.0)
+                    Dim width = CInt(pageSize.Width * dpi / 72.0)
+                    Dim height = CInt(pageSize.Height * dpi / 72.0)
 
                     ' Render PDF page to image
                     Using pageImage As Image = pdfiumDocument.Render(pageIndex, width, height, PdfRenderFlags.CorrectFromDpi)
