@@ -160,7 +160,7 @@ Public Class Form1
         End Select
         ' 重置progressbar
         ProgressBar1.Value = 0
-        Labelprogress.Text = 0 & "%"
+        Labelprogress.Text = "0%"
         ' Start the background worker
         worker.RunWorkerAsync(dpi)
     End Sub
